@@ -1,0 +1,69 @@
+Namespace Networks.Old
+	Public Class NPWSNServer
+		Implements IConnectedNetworkProviderServer
+
+		Private WithEvents mWSN As LANREFEN.WSN
+
+		Public Event Connected(ByRef Connection As INetworkProviderConnection) Implements IConnectedNetworkProviderServer.Connected
+		Public Event IncomingRequest(ByVal RequestInfo As INetworkConnectionInfo, ByRef Accept As Boolean) Implements IConnectedNetworkProviderServer.IncomingRequest
+
+
+		''' <summary>
+		''' If the component cannot be created, the error is swallowed and mWSN stays Nothing, so
+		''' Listen and StopListening would then throw.
+		''' </summary>
+		Public Sub New()
+			Try
+				mWSN = New LANREFEN.WSNClass
+			Catch
+			End Try
+		End Sub
+
+		Public Overloads Function Listen(ByVal Where As Object) As Boolean Implements IConnectedNetworkProviderServer.Listen
+			' Where must convert to an Integer port, unlike NetProviderTCPServer, which takes a
+			' ListenInfo.
+			Dim myPort As Integer = CType(Where, Integer)
+			Return mWSN.StartListening(myPort, True)
+		End Function
+
+		Public Sub StopListening() Implements IConnectedNetworkProviderServer.StopListening
+			mWSN.StopListening()
+		End Sub
+
+		Private Sub mWSN_ConnectionRequest(ByVal hostname As String, ByVal HostIP As String, ByRef Accept As Boolean) Handles mWSN.ConnectionRequest
+			' Accept is ByRef, so the handler's decision goes back to the component. The port is
+			' always reported as 0.
+			RaiseEvent IncomingRequest(New NPWSNInfo(hostname, HostIP, 0), Accept)
+		End Sub
+
+		Private Sub mWSN_ClientConnected() Handles mWSN.ClientConnected
+			' Every connection wraps the same shared mWSN.
+			RaiseEvent Connected(New NPWSNConnection(mWSN))
+		End Sub
+
+	End Class
+	Public Class NPWSNInfo
+		Implements INetworkConnectionInfo
+
+		Public HostName As String
+		Public HostIP As String
+		Public Port As Integer
+
+		Public Sub New(ByVal Hostname As String, ByVal HostIP As String, ByVal Port As Integer)
+			Me.HostName = Hostname
+			Me.Port = Port
+			Me.HostIP = HostIP
+		End Sub
+
+	End Class
+
+	Public Class NPWSNConnection
+
+		Friend WithEvents mWSN As LANREFEN.WSN
+
+		Public Sub New(ByVal WSN As LANREFEN.WSN)
+			mWSN = WSN
+		End Sub
+	End Class
+
+End Namespace
