@@ -163,7 +163,7 @@ namespace LANREFEN
 	[ComSourceInterfaces("LANREFEN.IWinsockEvents\0\0")]
 	[Guid("D72A6507-21B1-4AF9-85C5-0DBC378C58E7")]
 	[ComImport]
-	public class WSNClass : IWinsockCommands, IWsnAutomation, __WSN_Event
+	public partial class WSNClass : IWinsockCommands, IWsnControl, __WSN_Event
 	{
 		/// <summary>
 		/// These externs must carry the same DispIds as the matching IWsnControl members so both
