@@ -46,7 +46,7 @@ Namespace BITS
 						Exit Do
 					End Try
 				Loop
-				ReleaseComObject(mEnum)
+				If IsComObject(mEnum) Then ReleaseComObject(mEnum)
 				Return mJobs
 			End Get
 		End Property
@@ -83,7 +83,8 @@ Namespace BITS
 				Dim MSG As String
 				Dim LCID As UInteger = UInteger.Parse(Thread.CurrentThread.CurrentUICulture.LCID)
 				mBCM.GetErrorDescription(ComEx.ErrorCode, LCID, MSG)
-				ReleaseComObject(mBCM)
+				If IsComObject(mBCM) Then ReleaseComObject(mBCM)
+				Throw New BITSException(MSG)
 			End If
 		End Sub
 

@@ -367,7 +367,7 @@ Namespace BITS
                 End Try
                 ' The error object is released after all reads. The File wrapper keeps its own
                 ' reference to BCF.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(BCE)
+                If System.Runtime.InteropServices.Marshal.IsComObject(BCE) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(BCE)
                 Return GetErrorInformation
             End If
         End Function
@@ -420,7 +420,7 @@ Namespace BITS
                     End Try
                 End While
                 ' Only the enumerator is released here. Each File still holds its own file object.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(BCFiles)
+                If System.Runtime.InteropServices.Marshal.IsComObject(BCFiles) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(BCFiles)
                 Return tmpFiles
             End Get
         End Property
