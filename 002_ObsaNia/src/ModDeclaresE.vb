@@ -18,6 +18,13 @@ Module ModDeclaresE
     ''' the single variable passed in.
     ''' </summary>
     Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef lpDest As Integer, ByRef lpSource As Integer, ByVal nCount As Integer)
+    ''' <summary>
+    ''' These copy nCount bytes from the address lpSource into a string buffer, a byte or a
+    ''' structure.
+    ''' </summary>
+    Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal lpDest As String, ByVal lpSource As Integer, ByVal nCount As Integer)
+    Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef lpDest As Byte, ByVal lpSource As Integer, ByVal nCount As Integer)
+    Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef lpDest As USER_INFO_3_API, ByVal lpSource As Integer, ByVal nCount As Integer)
     Public Declare Sub MoveMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef pDest As Integer, ByRef pSource As Integer, ByVal dwLength As Integer)
 
     ' UNTESTED below here

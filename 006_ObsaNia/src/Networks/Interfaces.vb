@@ -26,6 +26,8 @@ Namespace Networks
         ''' </summary>
         Delegate Sub IncomingRequestEventHandler(ByVal RequestInfo As INetworkConnectionInfo, ByRef Accept As Boolean)
         Delegate Sub ConnectedEventHandler(ByRef Connection As INetworkProviderConnection)
+        Event IncomingRequest As IncomingRequestEventHandler
+        Event Connected As ConnectedEventHandler
 
     End Interface
 
@@ -40,6 +42,12 @@ Namespace Networks
         Function SendText(ByVal Target As INetworkConnectionInfo, ByVal Text As String) As Boolean
         Event ReceivedText(ByVal Source As INetworkConnectionInfo, ByVal Text As String)
 
+    End Interface
+
+    ''' <summary>
+    ''' Describes a connection's other end; each provider has its own kind.
+    ''' </summary>
+    Public Interface INetworkConnectionInfo
     End Interface
 
     ''' <summary>

@@ -58,11 +58,44 @@ Namespace Networks.Old
 	End Class
 
 	Public Class NPWSNConnection
+		Implements INetworkProviderConnection
 
 		Friend WithEvents mWSN As LANREFEN.WSN
 
+		Public Event Terminated() Implements INetworkProviderConnection.Terminated
+		Public Event ReceivedText(ByVal Text As String) Implements INetworkProviderConnection.ReceivedText
+
 		Public Sub New(ByVal WSN As LANREFEN.WSN)
 			mWSN = WSN
+		End Sub
+
+		''' <summary>
+		''' The component reports no details of the other end, so this is always an empty info.
+		''' </summary>
+		Public ReadOnly Property ConnectionInfo() As INetworkConnectionInfo Implements INetworkProviderConnection.ConnectionInfo
+			Get
+				Return New NPWSNInfo("", "", 0)
+			End Get
+		End Property
+
+		''' <summary>
+		''' SendData reports no result, so this always returns True.
+		''' </summary>
+		Public Function SendText(ByVal Text As String) As Boolean Implements INetworkProviderConnection.SendText
+			mWSN.SendData(Text)
+			Return True
+		End Function
+
+		Public Sub Disconnect() Implements INetworkProviderConnection.Disconnect
+			mWSN.CloseConnection()
+		End Sub
+
+		Private Sub mWSN_IncomingData(ByVal DataStr As String) Handles mWSN.IncomingData
+			RaiseEvent ReceivedText(DataStr)
+		End Sub
+
+		Private Sub mWSN_ConnectionTerminated() Handles mWSN.ConnectionTerminated
+			RaiseEvent Terminated()
 		End Sub
 	End Class
 
