@@ -61,9 +61,9 @@ Public Class frmMain
                     JIC.Remove(BI.ID)
 
                     UpdateJob(BI, mJobItems(BI.ID))
-                    ' A job that reaches Completing is completed on this tick, so finished files
+                    ' A job that reaches Transferred is completed on this tick, so finished files
                     ' are handed over without user action.
-                    If BI.State = BITS.JobStates.Completing Then CompleteJob(BI)
+                    If BI.State = BITS.JobStates.Transferred Then CompleteJob(BI)
                 Else
                     LI = New ListViewItem
                     mJobItems.Add(BI.ID, LI)
@@ -142,7 +142,7 @@ Public Class frmMain
     Private Function GetJobStatusString(ByVal S As BITS.JobStates) As String
 
         Select Case S
-            Case BITS.JobStates.Completed
+            Case BITS.JobStates.Acknowledged
                 GetJobStatusString = "Completed"
 
             Case BITS.JobStates.Cancelled
@@ -160,7 +160,7 @@ Public Class frmMain
             Case BITS.JobStates.Suspended
                 GetJobStatusString = "Paused"
 
-            Case BITS.JobStates.Completing
+            Case BITS.JobStates.Transferred
                 GetJobStatusString = "Completing"
 
             Case BITS.JobStates.Transferring
@@ -440,8 +440,40 @@ Public Class frmMain
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Cancels every selected job; the next refresh drops their rows.
+    ''' </summary>
     Private Sub mnuJobCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuJobCancel.Click
+        Dim DE As DictionaryEntry
 
+        For Each DE In mJobItems
+            If CType(DE.Value, ListViewItem).Selected Then
+                Try
+                    mBITS.Job(DE.Key).Cancel()
+
+                Catch ex As Exception
+                    ShowError(ex)
+
+                End Try
+            End If
+        Next
+    End Sub
+
+    Private Sub mnuJobPriority_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuJobPriorityForeground.Click, mnuJobPriorityHigh.Click, mnuJobPriorityNormal.Click, mnuJobPriorityLow.Click
+        Try
+            If sender Is mnuJobPriorityForeground Then
+                Me.SelectedJob.Priority = BITS.JobPriorities.Foreground
+            ElseIf sender Is mnuJobPriorityHigh Then
+                Me.SelectedJob.Priority = BITS.JobPriorities.High
+            ElseIf sender Is mnuJobPriorityNormal Then
+                Me.SelectedJob.Priority = BITS.JobPriorities.Normal
+            Else
+                Me.SelectedJob.Priority = BITS.JobPriorities.Low
+            End If
+
+        Catch ex As Exception
+            ShowError(ex)
+        End Try
     End Sub
 
 End Class
