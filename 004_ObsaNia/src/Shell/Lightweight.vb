@@ -466,7 +466,7 @@ Namespace Shell
             End If
             On Error GoTo 0
             If intRet <> 0 Then
-                LW_PathFindFileName = ""
+                LW_PathFindFileName = GetCString(PointerToString(intRet, False))
             Else
                 LW_PathFindFileName = PathStr
             End If
