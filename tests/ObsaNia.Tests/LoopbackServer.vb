@@ -70,17 +70,20 @@ Public Class LoopbackServer
         Return Condition()
     End Function
 
+    Private Shared ReadOnly mAnswered As New HashSet(Of Form)
+
     ''' <summary>
-    ''' Runs Answer on the first window that Matches once it is shown, as a user would answer a
-    ''' modal dialog.
+    ''' Runs Answer on the first window that Matches once it is shown and wasn't answered yet, as
+    ''' a user would answer a modal dialog.
     ''' </summary>
     Public Shared Sub AnswerWindow(ByVal Matches As Func(Of Form, Boolean), ByVal Answer As Action(Of Form))
         Dim Tmr As New Windows.Forms.Timer
         Tmr.Interval = 50
         AddHandler Tmr.Tick, Sub()
                                  For Each F As Form In Application.OpenForms
-                                     If F.Visible AndAlso Matches(F) Then
+                                     If F.Visible AndAlso Not mAnswered.Contains(F) AndAlso Matches(F) Then
                                          Tmr.Stop()
+                                         mAnswered.Add(F)
                                          Answer(F)
                                          Exit For
                                      End If

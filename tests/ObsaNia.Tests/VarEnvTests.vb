@@ -1,0 +1,68 @@
+Imports System.Runtime.Serialization.Formatters.Binary
+Imports ObsaNia
+
+Public Class VarEnvTests
+
+    Private Shared Function Sample() As VarEnv
+        Dim Env As New VarEnv
+        Env.FromString("Green=1;Cross=2;Fish=""Spinnaker tree fish""")
+        Env.SetVal("List", "a;b")
+        Return Env
+    End Function
+
+    Private Shared Sub AssertSameVariables(ByVal Expected As VarEnv, ByVal Actual As VarEnv)
+        Assert.Equal(Expected.Count, Actual.Count)
+        For Each Name As String In New String() {"green", "cross", "fish", "list"}
+            Assert.Equal(Expected.GetVal(Name, "?"), Actual.GetVal(Name, "!"))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FromStringSplitsQuotedPairsAndToStringGivesThemBack()
+        Dim Env As VarEnv = Sample()
+        Assert.Equal("1", Env("GREEN"))
+        Assert.Equal("Spinnaker tree fish", Env.GetVal("Fish"))
+        Assert.Equal("1 and %y%", Env.ExpandString("%green% and %y%"))
+
+        Dim Copy As New VarEnv
+        Copy.FromString(Env.ToString())
+        AssertSameVariables(Env, Copy)
+    End Sub
+
+    <Fact>
+    Public Sub FileRoundTripAndSections()
+        Dim Env As VarEnv = Sample()
+        Dim FileName As String = Path.GetTempFileName()
+        Env.ToFile(FileName)
+        Dim Copy As New VarEnv
+        Copy.FromFile(FileName)
+        AssertSameVariables(Env, Copy)
+
+        IO.File.WriteAllText(FileName, "[First]" & vbCrLf & "a=1" & vbCrLf & "[Second]" & vbCrLf & "b=2" & vbCrLf)
+        Dim Section As New VarEnv
+        Section.FromFile(FileName, "first")
+        Assert.Equal("1", Section("a"))
+        Assert.False(Section.Exists("b"))
+        Section.FromFile(FileName, "missing")
+        Assert.Equal(1, Section.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CopyFromKeepsOrOverwritesAndSerializationKeepsAll()
+        Dim Env As VarEnv = Sample()
+        Dim Other As New VarEnv
+        Other.SetVal("green", "9")
+        Other.CopyFrom(Env)
+        Assert.Equal("9", Other("green"))
+        Assert.Equal("2", Other("cross"))
+        Other.CopyFrom(Env, True)
+        Assert.Equal("1", Other("green"))
+
+        Dim Stream As New MemoryStream
+        Dim Formatter As New BinaryFormatter
+        Formatter.Serialize(Stream, Env)
+        Stream.Position = 0
+        AssertSameVariables(Env, DirectCast(Formatter.Deserialize(Stream), VarEnv))
+    End Sub
+
+End Class
