@@ -95,6 +95,12 @@ Module ModDeclaresB
     ''' </summary>
     Public Declare Function NetUserGetInfo Lib "netapi32" (ByVal servername As Integer, ByVal username As String, ByVal level As Integer, ByRef bufptr As Integer) As Integer
     Public Declare Function NetUserGetInfo Lib "netapi32" (ByVal servername As String, ByVal username As String, ByVal level As Integer, ByRef bufptr As Integer) As Integer
+    ''' <summary>
+    ''' Level 0 gives an array of addresses of the group names; an empty servername is the local
+    ''' machine.
+    ''' </summary>
+    Public Declare Function NetUserGetGroups Lib "netapi32" (ByVal servername As String, ByVal username As String, ByVal level As Integer, ByRef bufptr As Integer, ByVal prefmaxlen As Integer, ByRef entriesread As Integer, ByRef totalentries As Integer) As Integer
+    Public Declare Function NetUserGetLocalGroups Lib "netapi32" (ByVal servername As String, ByVal username As String, ByVal level As Integer, ByVal flags As Integer, ByRef bufptr As Integer, ByVal prefmaxlen As Integer, ByRef entriesread As Integer, ByRef totalentries As Integer) As Integer
     Public Declare Function NetAPIBufferFree Lib "netapi32" Alias "NetApiBufferFree" (ByVal Buffer As Integer) As Integer
 
     ''' <summary>

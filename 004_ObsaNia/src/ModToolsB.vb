@@ -49,7 +49,7 @@ Module ModToolsB
 
     Public Function DoubleToDate(ByVal DoubleVar As Double) As Date
         System.Diagnostics.Debugger.Break()
-        DoubleToDate = CDate(Format(DoubleVar, "dd.mm.yy") & " " & Format(DoubleVar, "h:m:s"))
+        DoubleToDate = Date.FromOADate(DoubleVar)
     End Function
 
     Public Function DeviceLock(ByRef sDrive As String, ByRef fLock As Boolean) As Boolean

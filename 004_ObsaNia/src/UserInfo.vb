@@ -101,6 +101,7 @@ Public Class UserInfo
     Private Const MAXCOMMENTSZ As Short = 256
 
     Private Const LG_INCLUDE_INDIRECT As Integer = &H1
+    Private Const MAX_PREFERRED_LENGTH As Integer = -1
 
 #End Region
 
@@ -433,6 +434,7 @@ Public Class UserInfo
         Dim Var As Integer
         Dim Ret As Integer
         Dim tmpUName As String = m_UserName & NullChar
+        Dim UServer As String = ""
 
         ' With no server, the call goes to the local machine.
         If m_Server = "" Then
@@ -443,7 +445,6 @@ Public Class UserInfo
              Var)
         Else
 
-            Dim UServer As String
             ' InStr = 1 means the name already starts with two backslashes. "srv" becomes "\\srv",
             ' and "\\srv" is kept as given.
             If InStr(m_Server, BkSlash & BkSlash) = 1 Then
@@ -514,11 +515,46 @@ Public Class UserInfo
             ' Any nonzero value counts as expired.
             m_UserInfo.PasswordExpired = tmpUserInfo.PasswordExpired <> 0
 
+            ' UServer is empty for the local machine.
+            m_Groups = GetGroupNames(UServer, tmpUName, False)
+            m_LocalGroups = GetGroupNames(UServer, tmpUName, True)
+
             Refresh = True
         End If
         ' The buffer is released on success and failure alike, whenever the API returned one. This
         ' comes after every string member was read from it.
         If Var <> 0 Then NetAPIBufferFree(Var)
+    End Function
+
+    ''' <summary>
+    ''' Reads the account's level-0 group names, an array of string addresses, from
+    ''' NetUserGetLocalGroups (indirect memberships included) or NetUserGetGroups. A failed call
+    ''' gives an empty list.
+    ''' </summary>
+    Private Function GetGroupNames(ByVal UServer As String, ByVal UName As String, ByVal LocalGroups As Boolean) As String()
+        Dim Var As Integer
+        Dim Ret As Integer
+        Dim EntriesRead As Integer
+        Dim TotalEntries As Integer
+        Dim Names(-1) As String
+
+        If LocalGroups Then
+            Ret = NetUserGetLocalGroups(UServer, UName, 0, LG_INCLUDE_INDIRECT, Var, MAX_PREFERRED_LENGTH, EntriesRead, TotalEntries)
+        Else
+            Ret = NetUserGetGroups(UServer, UName, 0, Var, MAX_PREFERRED_LENGTH, EntriesRead, TotalEntries)
+        End If
+
+        If Ret = NERR_Success Then
+            Dim NameAddress(3) As Byte
+            Dim i As Integer
+            ReDim Names(EntriesRead - 1)
+            For i = 0 To EntriesRead - 1
+                CopyMemory(NameAddress(0), Var + i * 4, 4)
+                Names(i) = PointerToString(BitConverter.ToInt32(NameAddress, 0), True)
+            Next
+        End If
+        If Var <> 0 Then NetAPIBufferFree(Var)
+        Return Names
     End Function
 
 
