@@ -105,7 +105,7 @@ Friend Class BackgroundCopyJob
 
     Public Sub EnumFiles(ByRef pEnum As IEnumBackgroundCopyFiles) Implements IBackgroundCopyJob.EnumFiles
         SyncLock Me
-            pEnum = New FileEnumerator(New List(Of BackgroundCopyFile)(mFiles))
+            pEnum = New ItemEnumerator(New List(Of BackgroundCopyFile)(mFiles))
         End SyncLock
     End Sub
 
@@ -351,26 +351,6 @@ Friend Class BackgroundCopyJob
             mTransferCompletionTime = mModificationTime
         End SyncLock
     End Sub
-
-    Private Class FileEnumerator
-        Implements IEnumBackgroundCopyFiles
-
-        Private mItems As List(Of BackgroundCopyFile)
-        Private mIndex As Integer
-
-        Public Sub New(ByVal Items As List(Of BackgroundCopyFile))
-            mItems = Items
-        End Sub
-
-        Public Sub [Next](ByVal celt As UInteger, ByRef rgelt As IBackgroundCopyFile, ByRef pceltFetched As UInteger) Implements IEnumBackgroundCopyFiles.Next
-            pceltFetched = 0
-            If celt > 0 And mIndex < mItems.Count Then
-                rgelt = mItems(mIndex)
-                mIndex += 1
-                pceltFetched = 1
-            End If
-        End Sub
-    End Class
 
 End Class
 

@@ -48,7 +48,7 @@ Public Class BackgroundCopyManager
     Public Sub EnumJobs(ByVal dwFlags As BG_JOB_ENUM, ByRef ppenum As IEnumBackgroundCopyJobs) Implements IBackgroundCopyManager.EnumJobs
         Dim AllUsers As Boolean = (dwFlags And BG_JOB_ENUM.BG_JOB_ENUM_ALLUSERS) <> 0
         SyncLock mJobs
-            ppenum = New JobEnumerator(mJobs.FindAll(Function(J) AllUsers OrElse J.Owner = Environment.UserName))
+            ppenum = New ItemEnumerator(mJobs.FindAll(Function(J) AllUsers OrElse J.Owner = Environment.UserName))
         End SyncLock
     End Sub
 
@@ -87,27 +87,36 @@ Public Class BackgroundCopyManager
         Return "Unknown error 0x" & Hex(hResult) & "."
     End Function
 
-    Private Class JobEnumerator
-        Implements IEnumBackgroundCopyJobs
+End Class
 
-        Private mItems As List(Of BackgroundCopyJob)
-        Private mIndex As Integer
+''' <summary>
+''' Hands out the jobs or files of a list one at a time; pceltFetched is 0 past the end.
+''' </summary>
+Friend Class ItemEnumerator
+    Implements IEnumBackgroundCopyJobs, IEnumBackgroundCopyFiles
 
-        Public Sub New(ByVal Items As List(Of BackgroundCopyJob))
-            mItems = Items
-        End Sub
+    Private mItems As System.Collections.IList
+    Private mIndex As Integer
 
-        ''' <summary>
-        ''' Hands out one job at a time; pceltFetched is 0 past the end.
-        ''' </summary>
-        Public Sub [Next](ByVal celt As UInteger, ByRef rgelt As IBackgroundCopyJob, ByRef pceltFetched As UInteger) Implements IEnumBackgroundCopyJobs.Next
-            pceltFetched = 0
-            If celt > 0 And mIndex < mItems.Count Then
-                rgelt = mItems(mIndex)
-                mIndex += 1
-                pceltFetched = 1
-            End If
-        End Sub
-    End Class
+    Public Sub New(ByVal Items As System.Collections.IList)
+        mItems = Items
+    End Sub
 
+    Private Function Fetch(ByVal celt As UInteger, ByRef pceltFetched As UInteger) As Object
+        pceltFetched = 0
+        If celt = 0 Or mIndex >= mItems.Count Then Return Nothing
+        mIndex += 1
+        pceltFetched = 1
+        Return mItems(mIndex - 1)
+    End Function
+
+    Public Sub NextJob(ByVal celt As UInteger, ByRef rgelt As IBackgroundCopyJob, ByRef pceltFetched As UInteger) Implements IEnumBackgroundCopyJobs.Next
+        Dim Item As Object = Fetch(celt, pceltFetched)
+        If Item IsNot Nothing Then rgelt = DirectCast(Item, IBackgroundCopyJob)
+    End Sub
+
+    Public Sub NextFile(ByVal celt As UInteger, ByRef rgelt As IBackgroundCopyFile, ByRef pceltFetched As UInteger) Implements IEnumBackgroundCopyFiles.Next
+        Dim Item As Object = Fetch(celt, pceltFetched)
+        If Item IsNot Nothing Then rgelt = DirectCast(Item, IBackgroundCopyFile)
+    End Sub
 End Class
