@@ -38,12 +38,19 @@ Public Class WizardTests
         Inherits WizardPageSummaryExt
 
         Public SharedName As String
+        Public HelpShown As Boolean
 
         Protected Overrides Sub EnterPage(ByVal NavType As Wizard.WizardNavigationDirections)
             ParentWizard.SetPageLayout(Wizard.WizardPageStyles.SummaryExt)
             ParentWizard.SetHeader("Summary", "Done")
+            ParentWizard.SetWatermark(New Bitmap(164, 313))
+            ParentWizard.SetButtonStateHelp(True)
             ParentWizard.SetFinalStep(True)
             SharedName = CStr(GetGlobalVar("name"))
+        End Sub
+
+        Protected Overrides Sub ShowHelp()
+            HelpShown = True
         End Sub
     End Class
 
@@ -96,6 +103,8 @@ Public Class WizardTests
         Assert.Equal(60, NamePage.Top)
         Assert.Equal(253, NamePage.Height)
 
+        Assert.Equal("WizardPageNormal", Host().Controls("picHeader").Controls("lblHeader").Text)
+        Assert.Throws(Of ApplicationException)(Sub() mWizard.SetWatermark(New Bitmap(1, 1)))
         mWizard.GoNext()
         Assert.False(mWizard.Pages.ContainsKey("summary"))
 
@@ -107,6 +116,10 @@ Public Class WizardTests
         Assert.Equal(160, Summary.Top)
         Assert.Equal(153, Summary.Height)
         Assert.Equal("Finish", Host().Controls("cmdFwd").Text)
+        Assert.NotNull(Host().Controls("panWatermark").BackgroundImage)
+        Assert.True(Host().Controls("cmdHelp").Visible)
+        mWizard.DoHelp()
+        Assert.True(Summary.HelpShown)
 
         mWizard.GoPrevious()
         Assert.True(Host().Controls.Contains(NamePage))
