@@ -23,9 +23,12 @@ Friend Class frmWorkerStatus
 
     End Sub
 
+    ''' <summary>
+    ''' The controller reports back through WorkerStarted, which keeps it for Cancel.
+    ''' </summary>
     Private Sub frmWorkerStatus_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
-        mController = New WorkerThreadWithStatusController(Me)
-        mController.Start(fTask)
+        Dim Controller As New WorkerThreadWithStatusController(Me)
+        Controller.Start(fTask)
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click

@@ -17,12 +17,7 @@ Public NotInheritable Class ToolsA
     ''' Returns the text before the first Chr(0), or the whole text when there is none.
     ''' </summary>
     Public Shared Function GetCString(ByVal Text As String) As String
-        Dim NullPos As Integer = InStr(Text, NullChar)
-        If NullPos > 0 Then
-            GetCString = Left(Text, NullPos - 1)
-        Else
-            GetCString = Text
-        End If
+        Return GetStrFromBufferA(Text)
     End Function
 
     ''' <summary>
