@@ -27,6 +27,11 @@ Public MustInherit Class Wizard
     Private mNextEnabled As Boolean
     Private mHelpEnabled As Boolean
     Private mFinalStep As Boolean
+    ''' <summary>
+    ''' Layout most recently set by SetPageLayout; SetWatermark checks it, because the watermark
+    ''' panel reports Visible False while the host is not yet shown.
+    ''' </summary>
+    Private mPageStyle As WizardPageStyles
 
     ''' <summary>
     ''' Height of the full page area. Normal layout takes the header height plus 2 off it, and
@@ -321,6 +326,8 @@ Public MustInherit Class Wizard
                 .Visible = True
             End With
 
+            mPageStyle = PageStyle
+
             'Remove any watermarks
             .panWatermark.BackgroundImage = Nothing
             .panWatermark.Visible = False
@@ -377,8 +384,8 @@ Public MustInherit Class Wizard
         End With
     End Sub
     Public Sub SetWatermark(ByRef Picture As Image)
-        ' Only the Summary and SummaryExt layouts make the watermark panel visible.
-        If Not HostForm.panWatermark.Visible Then Throw New ApplicationException("Tried to set watermark with a page style that does not allow watermarks")
+        ' Only the Summary and SummaryExt layouts show the watermark panel.
+        If mPageStyle <> WizardPageStyles.Summary AndAlso mPageStyle <> WizardPageStyles.SummaryExt Then Throw New ApplicationException("Tried to set watermark with a page style that does not allow watermarks")
         HostForm.panWatermark.BackgroundImage = Picture
     End Sub
 

@@ -39,11 +39,12 @@ Public Class WizardTests
 
         Public SharedName As String
         Public HelpShown As Boolean
+        Public ReadOnly Watermark As New Bitmap(164, 313)
 
         Protected Overrides Sub EnterPage(ByVal NavType As Wizard.WizardNavigationDirections)
             ParentWizard.SetPageLayout(Wizard.WizardPageStyles.SummaryExt)
             ParentWizard.SetHeader("Summary", "Done")
-            ParentWizard.SetWatermark(New Bitmap(164, 313))
+            ParentWizard.SetWatermark(Watermark)
             ParentWizard.SetButtonStateHelp(True)
             ParentWizard.SetFinalStep(True)
             SharedName = CStr(GetGlobalVar("name"))
@@ -139,6 +140,16 @@ Public Class WizardTests
         Assert.True(mWizard.Cancelled)
         Assert.False(mWizard.Finished)
         Assert.Null(Host())
+    End Sub
+
+    <Fact>
+    Public Sub StartPageWithSummaryLayoutTakesItsWatermark()
+        mWizard.Start("summary")
+        Dim Summary As SummaryPage = DirectCast(mWizard.Pages("summary"), SummaryPage)
+        Assert.Same(Summary.Watermark, Host().Controls("panWatermark").BackgroundImage)
+
+        mWizard.GotoPage("name")
+        Assert.Throws(Of ApplicationException)(Sub() mWizard.SetWatermark(New Bitmap(1, 1)))
     End Sub
 
     <Fact>
