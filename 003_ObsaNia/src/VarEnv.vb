@@ -150,9 +150,10 @@ Public Class VarEnv
         While aEnum.MoveNext()
             Dim aPos As Collections.DictionaryEntry = aEnum.Current
 
-            ' With Overwrite False, keys already present here keep their current values.
-            If Overwrite = True OrElse Not Me.Dictionary.Contains(aPos.Key) Then
-                Me.SetVal(CStr(aPos.Key), CStr(aPos.Value))
+            ' Each copy is stored under the prefix followed by its name. With Overwrite False,
+            ' names already present here keep their current values.
+            If Overwrite = True OrElse Not Me.Exists(aPfx & CStr(aPos.Key)) Then
+                Me.SetVal(aPfx & CStr(aPos.Key), CStr(aPos.Value))
             End If
         End While
     End Sub

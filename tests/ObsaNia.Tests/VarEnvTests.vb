@@ -58,6 +58,16 @@ Public Class VarEnvTests
         Other.CopyFrom(Env, True)
         Assert.Equal("1", Other("green"))
 
+        Dim Prefixed As New VarEnv
+        Prefixed.SetVal("green", "Keep")
+        Prefixed.SetVal("p_cross", "9")
+        Prefixed.CopyFrom(Env, False, " P_ ")
+        Assert.Equal("Keep", Prefixed("green"))
+        Assert.Equal("1", Prefixed("p_green"))
+        Assert.Equal("9", Prefixed("p_cross"))
+        Prefixed.CopyFrom(Env, True, "p_")
+        Assert.Equal("2", Prefixed("p_cross"))
+
         Dim Stream As New MemoryStream
         Dim Formatter As New BinaryFormatter
         Formatter.Serialize(Stream, Env)
