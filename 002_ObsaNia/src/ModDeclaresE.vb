@@ -104,7 +104,7 @@ Module ModDeclaresE
 
 
     Public Declare Function CreatePopupMenu Lib "user32" () As Integer
-    Public Declare Function AppendMenu Lib "user32" Alias "AppendMenuA" (ByVal hMenu As Integer, ByVal wFlags As Integer, ByVal wIDNewItem As Integer, ByVal lpNewItem As Long) As Integer
+    Public Declare Function AppendMenu Lib "user32" Alias "AppendMenuA" (ByVal hMenu As Integer, ByVal wFlags As Integer, ByVal wIDNewItem As Integer, ByVal lpNewItem As String) As Integer
     Public Declare Function CheckMenuItem Lib "user32" (ByVal hMenu As Integer, ByVal wIDCheckItem As Integer, ByVal wCheck As Integer) As Integer
     Public Declare Function DeleteMenu Lib "user32" (ByVal hMenu As Integer, ByVal nPosition As Integer, ByVal wFlags As Integer) As Integer
     Public Declare Function DestroyMenu Lib "user32" (ByVal hMenu As Integer) As Integer
@@ -346,7 +346,7 @@ Module ModDeclaresE
     ''' </summary>
     Public Const CDDS_ITEM As Integer = &H10000
     Public Const CDDS_SUBITEM As Integer = &H20000
-    Public Const CDDS_ITEMPREPAINT As Boolean = (CDDS_ITEM Or CDDS_PREPAINT)
+    Public Const CDDS_ITEMPREPAINT As Integer = (CDDS_ITEM Or CDDS_PREPAINT)
 
     '// Return values for notifications
     Public Const CDRF_DODEFAULT As Short = &H0

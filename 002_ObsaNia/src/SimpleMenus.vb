@@ -138,6 +138,7 @@ Public Class SimplePopupMenu
             mLI_DefaultEntry = DefaultEntry
             mLI_Checked = [Checked]
             mLI_HasSubmenu = (Not Submenu Is Nothing)
+            mLI_VBar = mii.fType
         End If
         Return Success
     End Function
@@ -336,6 +337,7 @@ Public Class SimplePopupMenu
     Private mLI_DefaultEntry As Boolean
     Private mLI_Checked As Boolean
     Private mLI_HasSubmenu As Boolean
+    Private mLI_VBar As Integer
 
     ''' <summary>
     ''' Turns the most recent item into a submenu owner. The item is deleted with its key here, and
@@ -381,6 +383,8 @@ Public Class SimplePopupMenu
                 mSubmenu.CompleteSubmenu()
             Else
                 mRedirectToSubmenu = False
+                ' The re-added item takes back the column break it had.
+                mVBar = mLI_VBar
                 AddMenuItem(mLI_Key, mLI_Caption, CType(mLI_ItemBitmap, Drawing.Bitmap), mLI_Enabled, mLI_DefaultEntry, mLI_Checked, mSubmenu, mLI_hBitmap)
                 mPreservedSubmenus.Add(mSubmenu)
                 mSubmenu = Nothing

@@ -429,8 +429,8 @@ Public MustInherit Class Wizard
             'Now check if the page has allowed navigation
             If Not Force Then NewTarget = LocalNewTarget
 
-            'Check for redirection or close
-            If NewTarget = "" Then Exit Function
+            'Check for a refusal; a forced leave always goes on
+            If NewTarget = "" And Not Force Then Exit Function
 
             'Destroy the page
             .LeavePage()

@@ -93,14 +93,15 @@ Public Class LibraryTests
             Assert.Equal("/tmp", Inner.Text)
             Assert.Equal(1, Changes)
 
-            Button.Refresh()
+            Button.BorderColor = Color.Blue
+            Application.DoEvents()
             Application.DoEvents()
             Dim Screen As New Bitmap(Host.Width, Host.Height)
             Using G As Graphics = Graphics.FromImage(Screen)
                 G.CopyFromScreen(Button.PointToScreen(Point.Empty), Point.Empty, Button.Size)
             End Using
-            Assert.Equal(Color.Red.ToArgb(), Screen.GetPixel(Button.Width \ 2, 0).ToArgb())
-            Assert.Equal(Color.GhostWhite.ToArgb(), Screen.GetPixel(Button.Width \ 2, Button.Height \ 2).ToArgb())
+            Assert.Equal(Color.Blue.ToArgb(), Screen.GetPixel(Button.Width \ 2, 0).ToArgb())
+            Assert.Equal(SystemColors.Control.ToArgb(), Screen.GetPixel(Button.Width \ 2, Button.Height \ 2).ToArgb())
         End Using
     End Sub
 

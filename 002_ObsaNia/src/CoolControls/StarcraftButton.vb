@@ -49,11 +49,11 @@ Public Class StarcraftButton
         Dim MyPen As Pen
 
         MyGraphics = Me.CreateGraphics()
-        MyPen = New Pen(Color.Red, Width)
+        MyPen = New Pen(Border, Width)
         MyPen.StartCap = System.Drawing.Drawing2D.LineCap.Round
         MyPen.EndCap = System.Drawing.Drawing2D.LineCap.Round
 
-        MyGraphics.Clear(Color.GhostWhite)
+        MyGraphics.Clear(Back)
 
         ' With pen width 1, Width \ 2 is 0 and the size shrinks by 1, so Right and Bottom land on
         ' the last pixel inside the control.
@@ -70,6 +70,9 @@ Public Class StarcraftButton
         MyGraphics.DrawLine(MyPen, MyRec.Left + Radius, MyRec.Bottom, MyRec.Right - Radius, MyRec.Bottom)
         MyGraphics.DrawLine(MyPen, MyRec.Left, MyRec.Top + Radius, MyRec.Left, MyRec.Bottom - Radius)
         MyGraphics.DrawLine(MyPen, MyRec.Right, MyRec.Top + Radius, MyRec.Right, MyRec.Bottom - Radius)
+
+        MyPen.Dispose()
+        MyGraphics.Dispose()
     End Sub
 
     <System.ComponentModel.Category("Appearance"), _
@@ -80,6 +83,7 @@ Public Class StarcraftButton
         End Get
         Set(ByVal Value As Color)
             mBorderColor = Value
+            Me.Invalidate()
         End Set
     End Property
 
