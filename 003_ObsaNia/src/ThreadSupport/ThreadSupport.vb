@@ -91,8 +91,14 @@ Public Class WorkerThreadWithStatusController
         ' supplied.
         If Not Worker Is Nothing Then Me.mWorker = Worker
 
-        ' Initialize the worker object now
-        Me.mWorker.Initialize(Me)
+        ' Initialize the worker object now. A Start that fails here leaves the controller free
+        ' to start again.
+        Try
+            Me.mWorker.Initialize(Me)
+        Catch
+            Me.mRunning = False
+            Throw
+        End Try
 
         ' Create the thread with the function to call from
         ' the Worker object
