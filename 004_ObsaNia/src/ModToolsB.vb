@@ -48,7 +48,6 @@ Module ModToolsB
     End Function
 
     Public Function DoubleToDate(ByVal DoubleVar As Double) As Date
-        System.Diagnostics.Debugger.Break()
         DoubleToDate = Date.FromOADate(DoubleVar)
     End Function
 

@@ -202,9 +202,8 @@ Public Class UserInfo
         Get
             ' PasswordAge is in seconds. A value of 0 or less leaves the default Date.
             If m_UserInfo.PasswordAge > 0 Then
-                ' Counted back from today at midnight, not from now. An age of 86400 gives
-                ' yesterday at midnight, whatever the time of day.
-                LastPasswordChange = DateAdd(DateInterval.Second, -m_UserInfo.PasswordAge, Today)
+                ' Counted back from now. An age of 86400 gives this time yesterday.
+                LastPasswordChange = DateAdd(DateInterval.Second, -m_UserInfo.PasswordAge, Now)
             End If
         End Get
     End Property
@@ -412,7 +411,7 @@ Public Class UserInfo
         CannotChangePassword = &H40
         EncryptedTextPasswordAllowed = &H80
         NormalAccount = &H200
-        PasswordNotExpiring = &HFFFFFFFF
+        PasswordNotExpiring = &H10000
         SmartcardRequired = &H40000
         TrustedAccount = &H80000
         SensitiveAccount = &H100000

@@ -4,9 +4,11 @@
 #define _GNU_SOURCE
 #include <grp.h>
 #include <pwd.h>
+#include <shadow.h>
 #include <stdio.h>
 #include <string.h>
 #include <strings.h>
+#include <time.h>
 #include <unistd.h>
 #include "win32.h"
 
@@ -111,6 +113,9 @@ EXPORT unsigned NetUserGetInfo(const char *serverName, const char *userName, uns
     info->logon_server = put_utf16(&at, "\\\\*");
     info->priv = account->pw_uid == 0 ? 2 : 1;
     info->flags = 0x201;
+    struct spwd *shadow = getspnam(userName);
+    if (shadow != NULL && shadow->sp_lstchg > 0)
+        info->password_age = (uint32_t)(time(NULL) - shadow->sp_lstchg * 86400L);
     info->acct_expires = 0xFFFFFFFFu;
     info->max_storage = 0xFFFFFFFFu;
     info->units_per_week = 168;

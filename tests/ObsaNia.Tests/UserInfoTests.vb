@@ -28,6 +28,9 @@ Public Class UserInfoTests
         Next
         Assert.Null(User.Group(Groups.Length))
         Assert.Equal(New Date(1970, 1, 1), User.LastLogonDate)
+        Assert.Equal(0, CInt(User.Flags And UserInfo.UserFlags.PasswordNotExpiring))
+        Dim Changed As Date = DateTimeOffset.FromUnixTimeSeconds(CLng(Run("getent shadow $(id -un) | cut -d: -f3")) * 86400).LocalDateTime
+        Assert.InRange(User.LastPasswordChange, Changed.AddSeconds(-5), Changed.AddSeconds(5))
     End Sub
 
     <Fact>

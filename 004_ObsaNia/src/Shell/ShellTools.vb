@@ -136,7 +136,7 @@ Public Class ShellTools
         ' cbSize must hold the structure's size before the call reads it.
         SEI.cbSize = Len(SEI)
         SEI.hwnd = OwnerHwnd
-        SEI.fMask = &H4C
+        SEI.fMask = &HC
         SEI.lpDirectory = Directory
         SEI.lpIDList = IDList
         SEI.lpParameters = Parameters
