@@ -315,7 +315,14 @@ Public Class frmMain
     End Sub
 
     Private Sub tmrUpdate_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrUpdate.Tick
-        UpdateJobs()
+        ' The timer waits while a tick runs, so an error box that the tick shows is not shown
+        ' again by the next tick.
+        tmrUpdate.Stop()
+        Try
+            UpdateJobs()
+        Finally
+            tmrUpdate.Start()
+        End Try
     End Sub
 
     Private Sub mnuJobAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuJobAdd.Click
@@ -391,7 +398,7 @@ Public Class frmMain
 
                     ' Any failure after CreateJob cancels the job, so a half-configured job never
                     ' stays in the queue.
-                    J.Cancel()
+                    If Not J Is Nothing Then J.Cancel()
 
                     ShowError(ex)
                     Exit Sub
@@ -399,6 +406,7 @@ Public Class frmMain
             End With
 
         Finally
+            If Not frm Is Nothing Then frm.Dispose()
             tmrUpdate.Start()
 
         End Try

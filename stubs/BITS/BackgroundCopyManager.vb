@@ -26,6 +26,7 @@ Public Class BackgroundCopyManager
     Private Shared ReadOnly mJobs As New List(Of BackgroundCopyJob)
 
     Public Sub CreateJob(ByVal DisplayName As String, ByVal Type As BG_JOB_TYPE, ByRef pJobId As Guid, ByRef ppJob As IBackgroundCopyJob) Implements IBackgroundCopyManager.CreateJob
+        If DisplayName Is Nothing OrElse DisplayName.Length > 256 Then Throw Failure(E_INVALIDARG)
         Dim NewJob As New BackgroundCopyJob(DisplayName)
         SyncLock mJobs
             mJobs.Add(NewJob)

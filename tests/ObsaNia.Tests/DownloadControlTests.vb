@@ -132,6 +132,17 @@ Public Class DownloadControlTests
     End Sub
 
     <Fact>
+    Public Sub JobThatCannotBeCreatedShowsTheError()
+        Dim Caption As String = Nothing
+        LoopbackServer.AnswerWindow(Function(F) F.Text = "Error", Sub(F)
+                                                                      Caption = F.Text
+                                                                      F.Close()
+                                                                  End Sub)
+        AddJob(New String("x"c, 257), mServer.BaseUrl & "report.txt")
+        Assert.Equal("Error", Caption)
+    End Sub
+
+    <Fact>
     Public Sub ErrorDetailsOfAFailedJobAreShown()
         AddJob("failed job", mServer.BaseUrl & "nowhere.txt")
         Assert.True(LoopbackServer.WaitFor(Function() RowStatus("failed job") = "Error"))
