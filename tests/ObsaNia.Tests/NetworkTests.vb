@@ -32,6 +32,8 @@ Public Class NetworkTests
                                                Return Offered = 1
                                            End Function))
         Assert.Null(Connection)
+        Refused.ReceiveTimeout = 2000
+        Assert.Equal(0, Refused.GetStream().Read(New Byte(0) {}, 0, 1))
 
         Accept = True
         Dim Client As New TcpClient("127.0.0.1", Where.LocalPort)
@@ -54,6 +56,21 @@ Public Class NetworkTests
                                                Connection.CheckForMessages()
                                                Return Received = "world"
                                            End Function))
+
+        ' A handler slower than the poll interval still gets the text in the order it was sent.
+        Dim Texts As New List(Of String)
+        AddHandler Connection.ReceivedText, Sub(T)
+                                                If T = "first" Then Threading.Thread.Sleep(600)
+                                                SyncLock Texts
+                                                    Texts.Add(T)
+                                                End SyncLock
+                                            End Sub
+        Connection.AutoReceive = True
+        Client.GetStream().Write(Text.Encoding.ASCII.GetBytes("first"), 0, 5)
+        Threading.Thread.Sleep(300)
+        Client.GetStream().Write(Text.Encoding.ASCII.GetBytes("last"), 0, 4)
+        Assert.True(LoopbackServer.WaitFor(Function() Texts.Count = 2))
+        Assert.Equal({"first", "last"}, Texts)
 
         Connection.Disconnect()
         Server.StopListening()

@@ -415,8 +415,8 @@ Namespace BITS
                         Else
                             Exit While
                         End If
-                    Catch
-                        Exit While
+                    Catch Ex As Runtime.InteropServices.COMException
+                        Manager.RaiseBitsException(Ex)
                     End Try
                 End While
                 ' Only the enumerator is released here. Each File still holds its own file object.

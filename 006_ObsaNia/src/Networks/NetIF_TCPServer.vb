@@ -78,7 +78,7 @@ Namespace Networks
 					RaiseEvent IncomingRequest(Nothing, myAccept)
 					RaiseEvent ICNPS_IncomingRequest(Nothing, myAccept)
 					If myAccept = False Then
-
+						RequesterSocket.Close()
 					Else
 						'the recruiter decides to accept the client
 						Dim myConn As New TCPConnection(RequesterSocket)
@@ -250,7 +250,14 @@ Namespace Networks
 		End Sub
 
 		Private Sub mTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles mTimer.Elapsed
-			CheckForMessages()
+			' A tick that comes while the last one still reads or raises ReceivedText is skipped,
+			' so one thread at a time reads the socket and the text keeps its order.
+			If Not Threading.Monitor.TryEnter(mTimer) Then Exit Sub
+			Try
+				CheckForMessages()
+			Finally
+				Threading.Monitor.Exit(mTimer)
+			End Try
 		End Sub
 
 		Public Function ICNP_SendText(ByVal Text As String) As Boolean Implements INetworkProviderConnection.SendText
