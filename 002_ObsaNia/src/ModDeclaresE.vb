@@ -146,7 +146,7 @@ Module ModDeclaresE
         Dim cbSize As Integer
         Dim fMask As Integer
         Dim fType As Integer 'MFT_*
-        Dim fState As Integer ' ZALNEBEX_*
+        Dim fState As Integer ' MFS_*
         Dim wID As Integer
         Dim hSubmenu As Integer 'HMENU
         Dim hbmpChecked As Integer 'HBITMAP
@@ -161,7 +161,7 @@ Module ModDeclaresE
         Dim cbSize As Integer
         Dim fMask As Integer
         Dim fType As Integer 'MFT_*
-        Dim fState As Integer ' ZALNEBEX_*
+        Dim fState As Integer ' MFS_*
         Dim wID As Integer
         Dim hSubmenu As Integer 'HMENU
         Dim hbmpChecked As Integer 'HBITMAP
@@ -263,14 +263,14 @@ Module ModDeclaresE
     Public Const MFT_RIGHTORDER As Short = &H2000s
     Public Const MFT_RIGHTJUSTIFY As Short = MF_RIGHTJUSTIFY
     '
-    Public Const ZALNEBEX_GRAYED As Short = &H3s
-    Public Const ZALNEBEX_DISABLED As Short = ZALNEBEX_GRAYED
-    Public Const ZALNEBEX_CHECKED As Short = MF_CHECKED
-    Public Const ZALNEBEX_HILITE As Short = MF_HILITE
-    Public Const ZALNEBEX_ENABLED As Short = MF_ENABLED
-    Public Const ZALNEBEX_UNCHECKED As Short = MF_UNCHECKED
-    Public Const ZALNEBEX_UNHILITE As Short = MF_UNHILITE
-    Public Const ZALNEBEX_DEFAULT As Short = MF_DEFAULT
+    Public Const MFS_GRAYED As Short = &H3s
+    Public Const MFS_DISABLED As Short = MFS_GRAYED
+    Public Const MFS_CHECKED As Short = MF_CHECKED
+    Public Const MFS_HILITE As Short = MF_HILITE
+    Public Const MFS_ENABLED As Short = MF_ENABLED
+    Public Const MFS_UNCHECKED As Short = MF_UNCHECKED
+    Public Const MFS_UNHILITE As Short = MF_UNHILITE
+    Public Const MFS_DEFAULT As Short = MF_DEFAULT
     '
     Public Const TPM_LEFTBUTTON As Short = &H0s
     Public Const TPM_RIGHTBUTTON As Short = &H2s
