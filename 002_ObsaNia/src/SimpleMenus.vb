@@ -66,40 +66,40 @@ Public Class SimplePopupMenu
 
         mii.cbSize = Len(mii)
         If Caption <> "" Then
-            saveFlags = saveFlags Or &H40   'MIIM_STRING
+            saveFlags = saveFlags Or MIIM_STRING
             ' The string carries a trailing null, and cch counts it.
             mii.dwTypeData = Caption & vbNullChar
             mii.cch = Len(mii.dwTypeData)
         End If
         If Not ItemBitmap Is Nothing Then
-            saveFlags = saveFlags Or &H80   'MIIM_BITMAP
+            saveFlags = saveFlags Or MIIM_BITMAP
             ' Transparent pixels are filled with the back colour current at this call, so changing
             ' BackColor later does not redraw existing bitmaps.
             mii.hBitmap = ItemBitmap.GetHbitmap(mBackColor).ToInt32()
             If mii.hBitmap <> 0 Then mBitmapHandles.Add(mii.hBitmap)
         ElseIf hBitmap <> 0 Then
-            saveFlags = saveFlags Or &H80   'MIIM_BITMAP
+            saveFlags = saveFlags Or MIIM_BITMAP
             mii.hBitmap = hBitmap
         End If
         If [Enabled] = True Then
-            mii.fState = mii.fState Or 0 'MFS_ENABLED
+            mii.fState = mii.fState Or MFS_ENABLED
         Else
-            mii.fState = mii.fState Or 3 'MFS_DISABLED Or MFS_GRAYED
+            mii.fState = mii.fState Or MFS_DISABLED Or MFS_GRAYED
         End If
         If [Checked] = True Then
-            mii.fState = mii.fState Or 8 'MFS_CHECKED
+            mii.fState = mii.fState Or MFS_CHECKED
         Else
-            mii.fState = mii.fState Or 0 'MFS_UNCHECKED
+            mii.fState = mii.fState Or MFS_UNCHECKED
         End If
         If DefaultEntry = True Then
-            mii.fState = mii.fState Or 4096    'MFS_DEFAULT
+            mii.fState = mii.fState Or MFS_DEFAULT
         End If
-        saveFlags = saveFlags Or 1  'MIIM_STATE
+        saveFlags = saveFlags Or MIIM_STATE
 
         ' A bar requested by AddVerticalBar goes onto this item's type, starting a new column
         ' here, and is then consumed.
         If mVBar <> 0 Then
-            saveFlags = saveFlags Or &H100  'MIIM_FTYPE
+            saveFlags = saveFlags Or MIIM_FTYPE
             mii.fType = mii.fType Or mVBar
             mVBar = 0
         End If
@@ -111,13 +111,13 @@ Public Class SimplePopupMenu
             If SHMenu <> 0 Then
                 ReindexSubmenu(SHMenu, Submenu)
                 mii.hSubmenu = SHMenu
-                saveFlags = saveFlags Or &H4    'MIIM_SUBMENU
+                saveFlags = saveFlags Or MIIM_SUBMENU
             Else
                 Throw New PopupMenuExcption("Invalid submenu.")
             End If
         End If
 
-        saveFlags = saveFlags Or &H2    'MIIM_ID
+        saveFlags = saveFlags Or MIIM_ID
         mii.wID = mIndex + 1    'items are 1-based
         mLI_MenuID = mii.wID
         mii.fMask = saveFlags
@@ -178,8 +178,8 @@ Public Class SimplePopupMenu
         Else
             Dim mii As MENUITEMINFO
             mii.cbSize = Len(mii)
-            mii.fType = &H800   'MFT_SEPARATOR
-            mii.fMask = &H10    'MIIM_TYPE
+            mii.fType = MFT_SEPARATOR
+            mii.fMask = MIIM_TYPE
             Dim R As Integer = InsertMenuItem(hMenu, mIndex, 1, mii)
             If R <> 0 Then
                 mIndex += 1
@@ -203,9 +203,9 @@ Public Class SimplePopupMenu
         If mVBar <> 0 Then Throw New PopupMenuExcption("At least one menu item must be placed between two bars.")
 
         If Visible Then
-            mVBar = 32  'MFT_MENUBARBREAK
+            mVBar = MFT_MENUBARBREAK
         Else
-            mVBar = 64 'MFT_MENUBREAK
+            mVBar = MFT_MENUBREAK
         End If
         Return True
     End Function
@@ -254,16 +254,16 @@ Public Class SimplePopupMenu
         Dim mi2 As MENUINFO
         Dim hBr As Integer
         If Not mBackColor.Equals(Drawing.SystemColors.Menu) Then
-            mi2.fMask = mi2.fMask Or &H2 Or &H80000000   'MIM_BACKGROUND Or MIM_APPLYTOSUBMENUS
+            mi2.fMask = mi2.fMask Or MIM_BACKGROUND Or MIM_APPLYTOSUBMENUS
             hBr = CreateSolidBrush(Drawing.ColorTranslator.ToWin32(mBackColor))
             mi2.hbrBack = hBr
         End If
         If mAutoDismiss = True Then
-            mi2.fMask = mi2.fMask Or &H10 Or &H80000000 'MIM_STYLE Or MIM_APPLYTOSUBMENUS
-            mi2.dwStyle = mi2.dwStyle Or &H10000000    'MNS_AUTODISMISS
+            mi2.fMask = mi2.fMask Or MIM_STYLE Or MIM_APPLYTOSUBMENUS
+            mi2.dwStyle = mi2.dwStyle Or MNS_AUTODISMISS
         End If
         If mMaxHeight > 0 Then
-            mi2.fMask = mi2.fMask Or &H1 Or &H80000000  'MIM_MAXHEIGHT Or MIM_APPLYTOSUBMENUS
+            mi2.fMask = mi2.fMask Or MIM_MAXHEIGHT Or MIM_APPLYTOSUBMENUS
             mi2.cyMax = mMaxHeight
         End If
         If mBackColor.Equals(Drawing.SystemColors.Menu) = False Or mAutoDismiss = True Or mMaxHeight > 0 Then
@@ -277,8 +277,8 @@ Public Class SimplePopupMenu
         TPMFlags = TPMFlags Or Button
         ' TPM_RETURNCMD makes the call return the chosen ID instead of sending it to the owner
         ' window, so the brush is deleted only after the menu has closed.
-        TPMFlags = TPMFlags Or &H80 Or &H100       'TPM_NONOTIFY Or TPM_RETURNCMD
-        If Instant = True Then TPMFlags = TPMFlags Or &H4000 'TPM_NOANIMATION
+        TPMFlags = TPMFlags Or TPM_NONOTIFY Or TPM_RETURNCMD
+        If Instant = True Then TPMFlags = TPMFlags Or TPM_NOANIMATION
 
         If x < 0 Or y < 0 Then ToolsB.GetMouseCursorPos(x, y)
 
@@ -318,7 +318,7 @@ Public Class SimplePopupMenu
                 Dim InfoSubmenu As MENUITEMINFO
                 InfoSubmenu.cbSize = Len(InfoSubmenu)
                 InfoSubmenu.wID = mIndex + 1
-                InfoSubmenu.fMask = 2
+                InfoSubmenu.fMask = MIIM_ID
                 Dim R As Integer = SetMenuItemInfo(hSubmenu, I - 1, 1, InfoSubmenu)
                 If R <> 0 Then mItemKeys.Add(Submenu.ItemKey(SubmenuItems(I)))
             Else
@@ -360,8 +360,8 @@ Public Class SimplePopupMenu
             Err.Raise(vbObjectError, "SimplePopupMenu", "Cannot insert submenu after seperator/item without ID.")
         Else
             Dim R As Integer
-            ' Flag 0 selects the item by command ID, not by position.
-            R = DeleteMenu(hMenu, mLI_MenuID, 0)
+            ' MF_BYCOMMAND selects the item by command ID, not by position.
+            R = DeleteMenu(hMenu, mLI_MenuID, MF_BYCOMMAND)
             If R = 0 Then
                 Err.Raise(vbObjectError, "SimplePopupMenu", "Error adding submenu while removing last item.")
             Else

@@ -34,8 +34,8 @@ Friend Class frmWizardHost
         With panWatermark
             .Left = 0
             .Top = 0
-            .Width = 164     '(162 in Visual Basic 6.0)
-            .Height = 313
+            .Width = Wizard.WatermarkWidth     '(162 in Visual Basic 6.0)
+            .Height = Wizard.LargeClientHeight
         End With
 
         With picSummary

@@ -40,7 +40,7 @@ Public Class DummyTypeBuilder
     Public Sub AddProperty(ByVal Name As String, ByVal Type As Type, Optional ByVal Desc As String = Nothing, Optional ByVal Category As String = Nothing)
 
         ' DefineProperty
-        Dim objPropertyBuilder As System.Reflection.Emit.PropertyBuilder = mType.DefineProperty(Name, 0, Type, Nothing)
+        Dim objPropertyBuilder As System.Reflection.Emit.PropertyBuilder = mType.DefineProperty(Name, Reflection.PropertyAttributes.None, Type, Nothing)
         ' Description and Category are what property editors such as PropertyGrid show. When
         ' either is Nothing, that attribute is not applied at all.
         If Desc IsNot Nothing Then

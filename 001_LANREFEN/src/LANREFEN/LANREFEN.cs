@@ -9,7 +9,7 @@ namespace LANREFEN
 	/// type library exactly; renaming a member is harmless, changing a DispId breaks the call.
 	/// </summary>
 	[ComImport]
-	[TypeLibType(16)]
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[Guid("9F66A443-67C8-4616-BD5F-9DC153EDE327")]
 	public interface IWsnControl
 	{
@@ -158,7 +158,7 @@ namespace LANREFEN
 	/// Event source class: ComSourceInterfaces names IWinsockEvents, so sink methods must keep that
 	/// interface's signatures for connection points to deliver events.
 	/// </summary>
-	[TypeLibType(2)]
+	[TypeLibType(TypeLibTypeFlags.FCanCreate)]
 	[ClassInterface(ClassInterfaceType.None)]
 	[ComSourceInterfaces("LANREFEN.IWinsockEvents\0\0")]
 	[Guid("D72A6507-21B1-4AF9-85C5-0DBC378C58E7")]

@@ -22,7 +22,7 @@ namespace LANREFEN
 	/// which advises one __WSN_SinkHelper per handler on the component's connection point.
 	/// </summary>
 	[ComEventInterface(typeof(IWinsockEvents), typeof(__WSN_EventProvider))]
-	[TypeLibType(16)]
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public interface __WSN_Event
 	{

@@ -8,10 +8,10 @@ namespace WinsockNetwork
 	/// No InterfaceType attribute is declared, so the runtime treats this interface as dual.
 	/// Early-bound calls go through the vtable in the order the members are listed here, not by
 	/// DispId. Reordering, inserting or removing a member shifts every later slot, and calls then
-	/// reach the wrong native method. TypeLibType 16 only hides the interface from type-library
+	/// reach the wrong native method. FHidden only hides the interface from type-library
 	/// browsers and does not change how calls bind.
 	/// </summary>
-	[TypeLibType(16)]
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[Guid("2A724541-1BFE-4F19-BD12-231FBC0BE3F7")]
 	[ComImport]
 	public interface IWinsockControlV1
@@ -178,7 +178,7 @@ namespace WinsockNetwork
 	/// cast throws InvalidCastException if that IID is not exposed. Its vtable layout must still
 	/// match what the component publishes under this GUID.
 	/// </summary>
-	[TypeLibType(16)]
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[Guid("0F51610F-BEF3-4DF3-9EC1-937C09DAD39F")]
 	[ComImport]
 	public interface IWinsockControlV2
@@ -315,7 +315,7 @@ namespace WinsockNetwork
 	/// This interface has the same members, order and DispIds as IWinsockControlV1 under its own
 	/// GUID. A failed QueryInterface for this IID surfaces as InvalidCastException on the cast.
 	/// </summary>
-	[TypeLibType(16)]
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[Guid("3C7A69A6-9F45-473E-A2AC-448ADDFEEB0B")]
 	[ComImport]
 	public interface IWinsockControlV3
@@ -454,7 +454,7 @@ namespace WinsockNetwork
 	/// GUID. Any change to the member list must match the layout the component publishes for this
 	/// IID, independently of the other interfaces.
 	/// </summary>
-	[TypeLibType(16)]
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[Guid("C71F68B0-DD7D-4762-9A17-F9A8B7FD3962")]
 	[ComImport]
 	public interface IWinsockControlV4

@@ -13,7 +13,7 @@ Namespace Shell
             ' in place. For example, "C:\Temp" (7 characters) gets 253 nulls. A PathStr longer
             ' than 260 makes the count negative, and New String throws before On Error Resume Next
             ' is reached, so that error reaches the caller.
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             ' If the call raises, intRet keeps its initial 0 and the unchanged input is returned.
             ' The other wrappers that test intRet behave the same way.
@@ -27,7 +27,7 @@ Namespace Shell
         End Function
         Public Shared Function LW_PathQuoteSpaces(ByVal PathStr As String) As String
             Dim intRet As Integer
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             intRet = PathQuoteSpaces(sPath)
             On Error GoTo 0
@@ -81,7 +81,7 @@ Namespace Shell
             End If
         End Function
         Public Shared Function LW_PathRemoveArgs(ByVal PathStr As String) As String
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             PathRemoveArgs(sPath)
             ' These functions return no value, so a raised error is the only failure signal. Err
@@ -94,7 +94,7 @@ Namespace Shell
             On Error GoTo 0
         End Function
         Public Shared Function LW_PathRemoveBlanks(ByVal PathStr As String) As String
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             PathRemoveBlanks(sPath)
             If Err.Number = 0 Then
@@ -105,7 +105,7 @@ Namespace Shell
             On Error GoTo 0
         End Function
         Public Shared Function LW_PathRemoveExtension(ByVal PathStr As String) As String
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             PathRemoveExtension(sPath)
             If Err.Number = 0 Then
@@ -116,7 +116,7 @@ Namespace Shell
             On Error GoTo 0
         End Function
         Public Shared Function LW_PathStripPath(ByVal PathStr As String) As String
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             PathStripPath(sPath)
             If Err.Number = 0 Then
@@ -127,7 +127,7 @@ Namespace Shell
             On Error GoTo 0
         End Function
         Public Shared Function LW_PathUndecorate(ByVal PathStr As String) As String
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             PathUndecorate(sPath)
             If Err.Number = 0 Then
@@ -157,7 +157,7 @@ Namespace Shell
         ''' </summary>
         Public Shared Function LW_PathAddExtension(ByVal PathStr As String, ByVal Extension As String) As String
             Dim intRet As Integer
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             Dim sExt As String = Extension
             On Error Resume Next
             intRet = PathAddExtension(sPath, sExt)
@@ -170,7 +170,7 @@ Namespace Shell
         End Function
         Public Shared Function LW_PathAddAppend(ByVal PathStr As String, ByVal More As String) As String
             Dim intRet As Integer
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             Dim sMore As String = More
             On Error Resume Next
             intRet = PathAppend(sPath, sMore)
@@ -183,7 +183,7 @@ Namespace Shell
         End Function
         Public Shared Function LW_PathRenameExtension(ByVal PathStr As String, ByVal NewExt As String) As String
             Dim intRet As Integer
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             Dim sExt As String = NewExt
             On Error Resume Next
             intRet = PathRenameExtension(sPath, sExt)
@@ -199,7 +199,7 @@ Namespace Shell
             Dim sPath As String = PathStr & Chr(0)
             ' The converted path is written to a separate 260-character buffer, so the input only
             ' needs its terminator.
-            Dim sBuffer As String = New String(Chr(0), 260)
+            Dim sBuffer As String = New String(Chr(0), MAX_PATH)
             On Error Resume Next
             intRet = PathUnExpandEnvStrings(sPath, sBuffer, Len(sBuffer))
             On Error GoTo 0
@@ -213,7 +213,7 @@ Namespace Shell
             Dim intRet As Integer
             ' hDC must be a device context whose selected font is used to measure the text, and
             ' MaxWidth is in pixels. The path is shortened in place with an ellipsis.
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             intRet = PathCompactPath(hDC, sPath, MaxWidth)
             On Error GoTo 0
@@ -226,7 +226,7 @@ Namespace Shell
         Public Shared Function LW_PathCompactPathChars(ByVal PathStr As String, ByVal MaxWidth As Integer) As String
             Dim intRet As Integer
             Dim sPath As String = PathStr & Chr(0)
-            Dim sOutPath As String = New String(Chr(0), 260)
+            Dim sOutPath As String = New String(Chr(0), MAX_PATH)
             On Error Resume Next
             ' MaxWidth counts characters including the terminator, so 20 allows at most 19 visible
             ' characters. The last argument is a flags value left at 0.
@@ -242,7 +242,7 @@ Namespace Shell
             Dim intRet As Integer
             ' The result goes to a separate buffer, so "." and ".." segments are resolved without
             ' touching sPath. For example, "C:\a\..\b" gives "C:\b".
-            Dim sOutPath As String = New String(Chr(0), 260)
+            Dim sOutPath As String = New String(Chr(0), MAX_PATH)
             Dim sPath As String = PathStr
             On Error Resume Next
             intRet = PathCanonicalize(sOutPath, sPath)
@@ -256,7 +256,7 @@ Namespace Shell
         Public Shared Function LW_PathCreateFromUrl(ByVal PathStr As String) As String
             Dim intRet As Integer
             Dim sPath As String = PathStr & Chr(0)
-            Dim sOutPath As String = New String(Chr(0), 260)
+            Dim sOutPath As String = New String(Chr(0), MAX_PATH)
             On Error Resume Next
             intRet = PathCreateFromUrl(sPath, sOutPath, Len(sOutPath), 0)
             On Error GoTo 0
@@ -286,7 +286,7 @@ Namespace Shell
         End Function
         Public Shared Function LW_PathRemoveBackslash(ByVal PathStr As String) As String
             Dim intRet As Integer
-            Dim sPath As String = PathStr & New String(Chr(0), 260 - Len(PathStr))
+            Dim sPath As String = PathStr & New String(Chr(0), MAX_PATH - Len(PathStr))
             On Error Resume Next
             intRet = PathRemoveBackslash(sPath)
             On Error GoTo 0
