@@ -331,7 +331,6 @@ Public Class frmMain
         Dim url As String
         Dim local As String
         Dim J As BITS.Job
-        Dim BJ As BITS.Job
 
         ' The timer stays stopped while the dialog and any input boxes are open. Otherwise a tick
         ' could list the new job before its files are added. The Finally block restarts the timer
@@ -342,34 +341,33 @@ Public Class frmMain
             frm = New frmJobProperties
 
             With frm
-                If .ShowDialog() <> DialogResult.OK = True Then
+                If .ShowDialog() <> DialogResult.OK Then
                     Exit Sub
                 End If
 
                 Try
                     'Create job
                     J = mBITS.CreateJob(.txtName.Text)
-                    BJ = J
 
                     ' Set properties
-                    BJ.Description = IDC_Sig
+                    J.Description = IDC_Sig
 
                     ' Combo index 0 to 3 is mapped from Foreground down to Low. Any other index
                     ' leaves the job's default priority.
                     Select Case .cmbPriority.SelectedIndex
                         Case 0
-                            BJ.Priority = BITS.JobPriorities.Foreground
+                            J.Priority = BITS.JobPriorities.Foreground
                         Case 1
-                            BJ.Priority = BITS.JobPriorities.High
+                            J.Priority = BITS.JobPriorities.High
                         Case 2
-                            BJ.Priority = BITS.JobPriorities.Normal
+                            J.Priority = BITS.JobPriorities.Normal
                         Case 3
-                            BJ.Priority = BITS.JobPriorities.Low
+                            J.Priority = BITS.JobPriorities.Low
 
                     End Select
 
                     ' Configure proxy
-                    BJ.ProxyUsage = BITS.ProxyUsages.Preconfig
+                    J.ProxyUsage = BITS.ProxyUsages.Preconfig
 
                     ' Add files
                     For i = 0 To .lstFiles.Items.Count - 1
@@ -388,11 +386,10 @@ Public Class frmMain
                                 Exit Sub
                             End If
                         End While
-                        BJ.AddFile(url, IO.Path.Combine(.txtPath.Text, local))
+                        J.AddFile(url, IO.Path.Combine(.txtPath.Text, local))
                     Next
                     ' Everything's set up, now resume (start) the job.
-                    BJ.Resume()
-                    BJ = Nothing
+                    J.Resume()
 
                 Catch ex As Exception
 

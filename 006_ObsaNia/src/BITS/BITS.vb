@@ -26,7 +26,7 @@ Namespace BITS
 					Throw New BITSException(mComEx, mBCM)
 				End Try
 				' Jobs are fetched one at a time.
-				mFetchA = UInteger.Parse("1")
+				mFetchA = 1UI
 				Dim mJobs(-1) As Job
 				Do
 					Try
@@ -81,7 +81,7 @@ Namespace BITS
 			Dim mBCM As IBackgroundCopyManager = New BackgroundCopyManager
 			If mBCM Is Nothing = False Then
 				Dim MSG As String
-				Dim LCID As UInteger = UInteger.Parse(Thread.CurrentThread.CurrentUICulture.LCID)
+				Dim LCID As UInteger = CUInt(Thread.CurrentThread.CurrentUICulture.LCID)
 				mBCM.GetErrorDescription(ComEx.ErrorCode, LCID, MSG)
 				If IsComObject(mBCM) Then ReleaseComObject(mBCM)
 				Throw New BITSException(MSG)
@@ -102,7 +102,7 @@ Namespace BITS
 		''' </summary>
 		Friend Sub New(ByVal ComEx As COMException, ByVal BCM As IBackgroundCopyManager)
 			Dim MySelf As String
-			Dim LCID As UInteger = UInteger.Parse(Thread.CurrentThread.CurrentUICulture.LCID)
+			Dim LCID As UInteger = CUInt(Thread.CurrentThread.CurrentUICulture.LCID)
 			BCM.GetErrorDescription(ComEx.ErrorCode, LCID, MySelf)
 			Me.mEx = ComEx
 			Me.mMsg = MySelf

@@ -39,11 +39,11 @@ Namespace BITS
             ' BytesTotal arrives as an unsigned 64-bit value. Anything above Int64.MaxValue makes
             ' CLng overflow, and it is reported as -1.
             Try
-                GetProgress.BytesTotal = CLng(FP.BytesTotal.ToString)
+                GetProgress.BytesTotal = CLng(FP.BytesTotal)
             Catch Ex As OverflowException
                 GetProgress.BytesTotal = -1
             End Try
-            GetProgress.BytesTransferred = CLng(FP.BytesTransferred.ToString)
+            GetProgress.BytesTransferred = CLng(FP.BytesTransferred)
             ' The service returns Completed as an integer flag, so any nonzero value counts as
             ' done.
             GetProgress.Completed = FP.Completed <> 0

@@ -64,8 +64,7 @@ Namespace BITS
         End Property
 
         ''' <summary>
-        ''' The service works in unsigned seconds. Values pass through their decimal text to move
-        ''' between UInt32 and Integer.
+        ''' The service works in unsigned seconds, converted here to and from Integer.
         ''' </summary>
         Public Property MinimumRetryDelay() As Integer
             Get
@@ -74,16 +73,16 @@ Namespace BITS
                     mBCJ.GetMinimumRetryDelay(tmp)
                     ' A stored delay above Int32.MaxValue makes CInt throw OverflowException,
                     ' which this Catch does not handle.
-                    MinimumRetryDelay = CInt(tmp.ToString)
+                    MinimumRetryDelay = CInt(tmp)
                 Catch Ex As Runtime.InteropServices.COMException
                     Manager.RaiseBitsException(Ex)
                 End Try
             End Get
             Set(ByVal Value As Integer)
                 Try
-                    ' A negative Value makes UInt32.Parse throw OverflowException, not
-                    ' COMException, so the caller receives it directly.
-                    Dim tmp As UInt32 = UInt32.Parse(Value.ToString)
+                    ' A negative Value makes CUInt throw OverflowException, not COMException, so
+                    ' the caller receives it directly.
+                    Dim tmp As UInt32 = CUInt(Value)
                     mBCJ.SetMinimumRetryDelay(tmp)
                 Catch Ex As Runtime.InteropServices.COMException
                     Manager.RaiseBitsException(Ex)
@@ -100,14 +99,14 @@ Namespace BITS
                 Try
                     Dim tmp As UInt32
                     mBCJ.GetNoProgressTimeout(tmp)
-                    NoProgressTimeout = CInt(tmp.ToString)
+                    NoProgressTimeout = CInt(tmp)
                 Catch Ex As Runtime.InteropServices.COMException
                     Manager.RaiseBitsException(Ex)
                 End Try
             End Get
             Set(ByVal Value As Integer)
                 Try
-                    Dim tmp As UInt32 = UInt32.Parse(Value.ToString)
+                    Dim tmp As UInt32 = CUInt(Value)
                     mBCJ.SetNoProgressTimeout(tmp)
                 Catch Ex As Runtime.InteropServices.COMException
                     Manager.RaiseBitsException(Ex)
@@ -241,11 +240,11 @@ Namespace BITS
 
         ''' <summary>
         ''' Joins the two unsigned 32-bit halves into 100-nanosecond ticks. For example, high 1 and
-        ''' low 5 give 4294967301. Both halves go through text so their sign is never misread.
+        ''' low 5 give 4294967301. Both halves widen to Long, so their sign is never misread.
         ''' </summary>
         Private Function FileTimeToDate(ByVal FT As _FILETIME) As Date
-            Dim lTmpHI As Long = CLng(FT.dwHighDateTime.ToString)
-            Dim lTmpLO As Long = CLng(FT.dwLowDateTime.ToString)
+            Dim lTmpHI As Long = CLng(FT.dwHighDateTime)
+            Dim lTmpLO As Long = CLng(FT.dwLowDateTime)
             ' Date.FromFileTime returns local time. A zero FILETIME gives the FILETIME epoch, not
             ' an empty value.
             Return Date.FromFileTime(lTmpHI * 4294967296L + lTmpLO)
@@ -347,7 +346,7 @@ Namespace BITS
                 Return Nothing
             Else
                 ' Descriptions are requested in the language of the current UI culture.
-                Dim lCurCtx As Int32 = UInt32.Parse(System.Threading.Thread.CurrentThread.CurrentUICulture.LCID)
+                Dim lCurCtx As UInt32 = CUInt(System.Threading.Thread.CurrentThread.CurrentUICulture.LCID)
                 Dim BCF As IBackgroundCopyFile
                 Try
                     BCE.GetError(GetErrorInformation.Context, GetErrorInformation.Code)
@@ -380,13 +379,13 @@ Namespace BITS
             End Try
             ' Uses the same -1 rule as File.GetProgress for totals above Int64.MaxValue.
             Try
-                GetProgress.BytesTotal = CLng(JP.BytesTotal.ToString)
+                GetProgress.BytesTotal = CLng(JP.BytesTotal)
             Catch Ex As OverflowException
                 GetProgress.BytesTotal = -1
             End Try
-            GetProgress.BytesTransferred = CLng(JP.BytesTransferred.ToString)
-            GetProgress.FilesTotal = CInt(JP.FilesTotal.ToString)
-            GetProgress.FilesTransferred = CInt(JP.FilesTransferred.ToString)
+            GetProgress.BytesTransferred = CLng(JP.BytesTransferred)
+            GetProgress.FilesTotal = CInt(JP.FilesTotal)
+            GetProgress.FilesTransferred = CInt(JP.FilesTransferred)
         End Function
 
         Public ReadOnly Property Files() As File()
@@ -401,7 +400,7 @@ Namespace BITS
                 Dim BCF As IBackgroundCopyFile
                 Dim NF As System.UInt32
                 ' Files are fetched from the enumerator one at a time.
-                Dim One As System.UInt32 = UInt32.Parse("1")
+                Dim One As System.UInt32 = 1UI
                 ' The array starts empty, so a job with no files returns a zero-length array, not
                 ' Nothing.
                 Dim tmpFiles(-1) As File
