@@ -46,11 +46,11 @@ Public Class CodeProfiler
         If mSamples.Count < 2 Then Return "Not enough samples"
 
         Dim listSamples As New Collections.Hashtable(Math.Min(mSamples.Count, 30))
-        Dim catDefault As String
+        Dim catPrevious As String
         Dim i As Integer
         Dim newSample As Sample = mSamples(0)
-        Dim timeDefault As Date = newSample.Time
-        catDefault = newSample.Caption
+        Dim timePrevious As Date = newSample.Time
+        catPrevious = newSample.Caption
         Dim SampleCategory As String
         Dim timeLatest As Date
         Dim newSpan As SampleSpan
@@ -61,8 +61,8 @@ Public Class CodeProfiler
             timeLatest = newSample.Time
             ' The key pairs the previous caption with this one, trimmed and lowercased. Example:
             ' captions start, load, start, load give start_load twice, so its count is 2.
-            SampleCategory = catDefault.Trim.ToLower & "_" & newSample.Caption.Trim.ToLower
-            Dim difference As TimeSpan = timeLatest.Subtract(timeDefault)
+            SampleCategory = catPrevious.Trim.ToLower & "_" & newSample.Caption.Trim.ToLower
+            Dim difference As TimeSpan = timeLatest.Subtract(timePrevious)
 
             If listSamples.ContainsKey(SampleCategory) Then
                 ' SampleSpan is a structure, so this is a copy. It must be removed and added again
@@ -82,8 +82,8 @@ Public Class CodeProfiler
             ' occurrence.
             newSpan.Caption = newSample.Caption
             listSamples.Add(SampleCategory, newSpan)
-            timeDefault = timeLatest
-            catDefault = newSample.Caption
+            timePrevious = timeLatest
+            catPrevious = newSample.Caption
         Next
 
         'Now sort list by the original order in which samples were added

@@ -217,11 +217,11 @@ namespace LANREFEN
 		public __WSN_ClientConnectedEventHandler m_ClientConnectedDelegate;
 		public __WSN_ConnectionRequestEventHandler m_ConnectionRequestDelegate;
 
-		public void OutgoingData([In] [MarshalAs(UnmanagedType.BStr)] string a)
+		public void OutgoingData([In] [MarshalAs(UnmanagedType.BStr)] string DataStr)
 		{
 			if (m_OutgoingDataDelegate != null)
 			{
-				m_OutgoingDataDelegate(a);
+				m_OutgoingDataDelegate(DataStr);
 			}
 		}
 
@@ -257,11 +257,11 @@ namespace LANREFEN
 			}
 		}
 
-		public void IncomingData([In] [MarshalAs(UnmanagedType.BStr)] string a)
+		public void IncomingData([In] [MarshalAs(UnmanagedType.BStr)] string DataStr)
 		{
 			if (m_IncomingDataDelegate != null)
 			{
-				m_IncomingDataDelegate(a);
+				m_IncomingDataDelegate(DataStr);
 			}
 		}
 
@@ -274,14 +274,14 @@ namespace LANREFEN
 		}
 
 		/// <summary>
-		/// c is passed by ref so the handler's decision flows back to the component; with no
-		/// handler, c keeps the value the component supplied.
+		/// Accept is passed by ref so the handler's decision flows back to the component; with no
+		/// handler, Accept keeps the value the component supplied.
 		/// </summary>
-		public void ConnectionRequest([In] [MarshalAs(UnmanagedType.BStr)] string a, [In] [MarshalAs(UnmanagedType.BStr)] string b, ref bool c)
+		public void ConnectionRequest([In] [MarshalAs(UnmanagedType.BStr)] string hostname, [In] [MarshalAs(UnmanagedType.BStr)] string HostIP, ref bool Accept)
 		{
 			if (m_ConnectionRequestDelegate != null)
 			{
-				m_ConnectionRequestDelegate(a, b, ref c);
+				m_ConnectionRequestDelegate(hostname, HostIP, ref Accept);
 			}
 		}
 

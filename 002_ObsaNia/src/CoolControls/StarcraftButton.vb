@@ -44,20 +44,20 @@ Public Class StarcraftButton
         ' Each corner arc fills a 20 by 20 box, so below 20 pixels on a side the straight edges
         ' run backwards.
         Dim Radius As Integer = 10
-        Dim Width As Integer = 1
+        Dim PenWidth As Integer = 1
 
         Dim MyPen As Pen
 
         MyGraphics = Me.CreateGraphics()
-        MyPen = New Pen(Border, Width)
+        MyPen = New Pen(Border, PenWidth)
         MyPen.StartCap = System.Drawing.Drawing2D.LineCap.Round
         MyPen.EndCap = System.Drawing.Drawing2D.LineCap.Round
 
         MyGraphics.Clear(Back)
 
-        ' With pen width 1, Width \ 2 is 0 and the size shrinks by 1, so Right and Bottom land on
-        ' the last pixel inside the control.
-        Dim MyRec As Rectangle = New Rectangle(Width \ 2, Width \ 2, Me.Width - Width, Me.Height - Width)
+        ' With pen width 1, PenWidth \ 2 is 0 and the size shrinks by 1, so Right and Bottom land
+        ' on the last pixel inside the control.
+        Dim MyRec As Rectangle = New Rectangle(PenWidth \ 2, PenWidth \ 2, Me.Width - PenWidth, Me.Height - PenWidth)
 
         ' GDI+ angles run clockwise from 3 o'clock: 180 with a sweep of 90 is the top-left corner,
         ' and 0 with -90 is the top-right.

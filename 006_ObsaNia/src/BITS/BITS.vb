@@ -101,11 +101,11 @@ Namespace BITS
 		''' fails, its COMException escapes this constructor.
 		''' </summary>
 		Friend Sub New(ByVal ComEx As COMException, ByVal BCM As IBackgroundCopyManager)
-			Dim MySelf As String
+			Dim Description As String
 			Dim LCID As UInteger = CUInt(Thread.CurrentThread.CurrentUICulture.LCID)
-			BCM.GetErrorDescription(ComEx.ErrorCode, LCID, MySelf)
+			BCM.GetErrorDescription(ComEx.ErrorCode, LCID, Description)
 			Me.mEx = ComEx
-			Me.mMsg = MySelf
+			Me.mMsg = Description
 		End Sub
 
 		Friend Sub New(ByVal Message As String)
