@@ -40,7 +40,7 @@ Namespace Networks
 			mTimer.Interval = 500 ' half a sec
 
 			'start checking
-			If AutoCheck = MyReturn Then mTimer.Start()
+			If AutoCheck Then mTimer.Start()
 
 			Return MyReturn
 		End Function
